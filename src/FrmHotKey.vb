@@ -38,9 +38,10 @@ Public Class FrmHotKey
     End Property
 
     ''' <summary>
-    ''' Flags are cleared on Disposed so every way of closing ends hotkey setup.
+    ''' Flags are cleared on FormClosed and Disposed so every way of closing ends hotkey setup; a
+    ''' dialog that closes is only hidden.
     ''' </summary>
-    Private Sub HotKey_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+    Private Sub HotKey_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed, Me.FormClosed
         CF_Full_Screen_Programm.Hook.SetingHotKey = False
         CF_Full_Screen_Programm.Hook.RecHotKey = False
     End Sub

@@ -60,6 +60,7 @@ Public Class Full_Screen_Programm
     Public FSP_KEYBOARD_BUTTON_PRESENT As Integer
 
     Private FSP_SEND_APP_ALT_ENTER As Integer
+    Private FSP_LAUNCHER As Integer
 
 
     Private FSP_SET_FULLSCREEN_APP_TOP As Integer
@@ -95,7 +96,7 @@ Public Class Full_Screen_Programm
     Private Declare Sub keybd_event Lib "user32" (ByVal bVk As Byte, ByVal bScan As Byte, ByVal dwFlags As Integer, ByVal dwExtraInfo As Integer)
 
     Sub Beep()
-
+        CF_systemCommand(CF_Actions.CF_ACTION_BEEP)
     End Sub
 
     Public Overrides Function CF_pluginShowSetup() As System.Windows.Forms.DialogResult
@@ -473,6 +474,7 @@ Public Class Full_Screen_Programm
 
 
             FSP_SEND_APP_ALT_ENTER = StrComp(pluginConfig.readPluginField("/APPCONFIG/ALTENTER").ToUpper, "TRUE", CompareMethod.Text)
+            FSP_LAUNCHER = StrComp(pluginConfig.readPluginField("/APPCONFIG/LAUNCHER").ToUpper, "TRUE", CompareMethod.Text)
 
             buttonWidth = Integer.Parse(pluginConfig.readPluginField("/APPCONFIG/KEYBOARD/BUTTONSWIDTH"))
             buttonHeight = Integer.Parse(pluginConfig.readPluginField("/APPCONFIG/KEYBOARD/BUTTONSHEIGHT"))
@@ -566,6 +568,16 @@ Public Class Full_Screen_Programm
     Private Sub FSP_LAUNCH()
 
         procDE = New Process
+
+        ' LAUNCHER TRUE (0 by the StrComp rule): DEPATH only starts the program that shows the
+        ' window, so it runs apart from procDE, whose exit would shut the plugin down, and procDE
+        ' stays unstarted.
+        If FSP_LAUNCHER = 0 Then
+            Process.Start(New ProcessStartInfo(FSP_SET_DEPATH, FSP_sArguments) With {.WorkingDirectory = FSP_SET_DEPATH.Substring(0, FSP_SET_DEPATH.LastIndexOf("\"))})
+            API.SearchWindow(Nothing, FSP_WINDOWNAME, ThreadPriority.BelowNormal)
+            Return
+        End If
+
         procDE.StartInfo.FileName = FSP_SET_DEPATH
         ' The working directory is everything before the last backslash, so DEPATH must contain
         ' one. Otherwise Substring throws before the process starts.

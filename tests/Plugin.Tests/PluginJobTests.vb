@@ -1,0 +1,137 @@
+Imports System.Diagnostics
+Imports System.IO
+Imports centrafuse.Plugins
+Imports Plugin.CF_Full_Screen_Programm
+Imports Plugin.CF_Full_Screen_Programm.FullScreenProgramm
+
+Public Class PluginJobTests
+    Inherits PluginTest
+
+    <Fact>
+    Public Sub InitReadsSetingFromThePluginsFolder()
+        Dim fsp As Full_Screen_Programm = Init("SCREEN/BUTTONSSHOWTIME", "3", "BUTTON/KEYBOARD", "true", "BUTTON/REFRESHAPPWINDOW", "no",
+                                               "HOTKEY/SHOW", "17+65", "HOTKEY/HIDE", "", "KEYBOARD/BUTTONSWIDTH", "40")
+
+        Assert.Equal("FSProgramm2", fsp.CF_pluginName)
+        Assert.Equal("Navigator", fsp.CF_pluginDisplayName)
+        Assert.Equal(3000, fsp.FSP_SET_SCREEN_BUTTON_SHOW_TIME)
+        Assert.Equal(0, fsp.FSP_KEYBOARD_BUTTON_PRESENT)
+        Assert.NotEqual(0, fsp.FSP_REFRESHAPP_BUTTON_PRESENT)
+        Assert.True(HotKeyShow.Enable)
+        Assert.Equal({17, 65}, HotKeyShow.Key)
+        Assert.False(HotKeyHide.Enable)
+        Assert.NotNull(ComButton.CloseImage)
+        Assert.Equal(40, KeyBoardForm.ButtonWidth)
+    End Sub
+
+    <Fact>
+    Public Sub ShowWithAMissingProgramSaysPathNotFoundAndHides()
+        Dim fsp As Full_Screen_Programm = Init("DEPATH", "C:\Apps\missing.exe", "SCREEN/WIDTH", "600", "SCREEN/HEIGHT", "400")
+
+        fsp.CF_pluginShow()
+
+        Assert.Equal({"CF_DIALOG_OKONLY Path not found"}, Dialogs)
+        Assert.False(fsp.Visible)
+        Assert.Equal(New Size(600, 400), fsp.Size)
+    End Sub
+
+    <Fact>
+    Public Sub ScreenSwitchesBetweenWindowedAndFullScreen()
+        Dim fsp As Full_Screen_Programm = Init("SCREEN/X", "10", "SCREEN/Y", "20", "SCREEN/WIDTH", "600", "SCREEN/HEIGHT", "400", "SCREEN/BUTTONSTOP", "900",
+                                               "FULLSCREEN/X", "0", "FULLSCREEN/Y", "0", "FULLSCREEN/WIDTH", "800", "FULLSCREEN/HEIGHT", "480", "FULLSCREEN/BUTTONSWIDTH", "60")
+
+        fsp.Screen()
+        Assert.True(fsp.isFullscreen)
+        Assert.Equal(New Rectangle(0, 0, 800, 480), fsp.Bounds)
+        Assert.Equal(60, ComButton.Width)
+
+        fsp.Screen()
+        Assert.False(fsp.isFullscreen)
+        Assert.Equal(New Rectangle(10, 20, 600, 400), fsp.Bounds)
+        Assert.Equal(400 - 50, fsp.FSP_SET_SCREEN_BUTTON_TOP)
+        Assert.Equal(400 - 50, ComButton.Top)
+    End Sub
+
+    <Fact>
+    Public Sub ButtonBarExpandsByModeAndCollapsesOnTheTimer()
+        Dim fsp As Full_Screen_Programm = Init("SCREEN/WIDTH", "800", "SCREEN/BUTTONSLEFT", "740", "SCREEN/BUTTONSTOP", "70", "SCREEN/BUTTONSSHOWTIME", "4",
+                                               "FULLSCREEN/WIDTH", "800", "FULLSCREEN/BUTTONSLEFT", "100", "BUTTON/KEYBOARD", "FALSE")
+        fsp.SetFullScreen(False)
+
+        ' Windowed: Update, MinMax and Close, centred on 740 and kept inside 800.
+        Raise(ComButton, "OnClick")
+        Assert.Equal(3 * 50, ComButton.Width)
+        Assert.Equal(800 - 150, ComButton.Left)
+        Assert.True(ComButton.Update.Visible)
+        Assert.False(ComButton.Home.Visible)
+        Assert.Equal(4000, ComButton.Timer.Interval)
+
+        Raise(ComButton.Timer, "OnTick")
+        Assert.Equal(New Rectangle(740, 70, 50, 50), ComButton.Bounds)
+        Assert.False(ComButton.Close.Visible)
+
+        ' Full screen: Update, MinMax, Close and Home, centred on 100.
+        fsp.Screen()
+        Raise(ComButton, "OnClick")
+        Assert.Equal(4 * 50, ComButton.Width)
+        Assert.Equal(100 - 100, ComButton.Left)
+        Assert.True(ComButton.Home.Visible)
+        Assert.False(ComButton.Keyboard.Visible)
+    End Sub
+
+    ''' <summary>
+    ''' A copy of sleep, named as DEPATH's program, stands for the running program. A missing
+    ''' DEPATH shows the dialog; answered other than OK, the plug-in stays shown.
+    ''' </summary>
+    Private Function ShowWithProgram() As Process
+        Dim program As String = Path.Combine(Path.GetTempPath(), "fspnav")
+        If Not File.Exists(program) Then File.Copy("/bin/sleep", program)
+        Dim running As Process = Process.Start(program, "60")
+        DialogAnswer = DialogResult.Cancel
+        Init("DEPATH", "C:\Apps\fspnav.exe").CF_pluginShow()
+        Assert.True(Plugin.Visible)
+        Commands.Clear()
+        Return running
+    End Function
+
+    <Fact>
+    Public Sub CloseEndsTheProgramAndGoesHome()
+        Dim running As Process = ShowWithProgram()
+
+        Raise(ComButton.Close, "OnClick")
+
+        Assert.True(running.WaitForExit(5000))
+        Assert.False(Plugin.Visible)
+        Assert.False(ComButton.Visible)
+        Assert.Equal({CF_Actions.CF_ACTION_GOHOME}, Commands.ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub HomeHidesAndKeepsTheProgramRunning()
+        Dim running As Process = ShowWithProgram()
+
+        Raise(ComButton.Home, "OnClick")
+
+        Assert.False(Plugin.Visible)
+        Assert.Equal({CF_Actions.CF_ACTION_GOHOME}, Commands.ToArray())
+        Assert.False(running.HasExited)
+        running.Kill()
+    End Sub
+
+    <Fact>
+    Public Sub KeyboardButtonSwitchesToTheFullScreenLayoutAndBack()
+        Dim fsp As Full_Screen_Programm = Init("SCREEN/WIDTH", "600", "FULLSCREEN/WIDTH", "800")
+        fsp.SetFullScreen(False)
+
+        AddHandler Application.ThreadException, Sub(o, e) Console.WriteLine("THREADEX " & e.Exception.GetType.Name)
+        Raise(ComButton.Keyboard, "OnClick")
+        Console.WriteLine("after click " & KeyBoardForm.IsDisposed)
+        Assert.True(fsp.isKeyboard)
+        Assert.Equal(800, fsp.Width)
+
+        Raise(ComButton.Keyboard, "OnClick")
+        Assert.False(fsp.isKeyboard)
+        Assert.Equal(600, fsp.Width)
+    End Sub
+
+End Class
