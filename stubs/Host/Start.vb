@@ -1,6 +1,6 @@
 ' Stand-in for the host program: its short start. It opens a home window, loads the plug-in from
 ' plugins\FSProgramm2\Plugin.dll as the host loads plug-ins, and answers the plug-in's commands
-' and dialogs. Run it from the run folder that stubs/start.sh lays out.
+' and dialogs. Run it in a run folder that stubs/layout.sh lays out; stubs/start.sh does both.
 Imports System.Reflection
 Imports centrafuse.Plugins
 

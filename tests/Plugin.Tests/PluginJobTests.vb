@@ -107,15 +107,38 @@ Public Class PluginJobTests
     End Sub
 
     <Fact>
-    Public Sub HomeHidesAndKeepsTheProgramRunning()
+    Public Sub HomeKeepsTheProgramRunningUntilThePluginCloses()
         Dim running As Process = ShowWithProgram()
 
         Raise(ComButton.Home, "OnClick")
-
         Assert.False(Plugin.Visible)
         Assert.Equal({CF_Actions.CF_ACTION_GOHOME}, Commands.ToArray())
         Assert.False(running.HasExited)
-        running.Kill()
+
+        Plugin.CF_pluginClose()
+        Assert.True(running.WaitForExit(5000))
+    End Sub
+
+    <Fact>
+    Public Sub LongPressBeepsAndHandsTheGrabPointToTheMouseHook()
+        Dim fsp As Full_Screen_Programm = Init("SCREEN/X", "0", "SCREEN/Y", "0", "SCREEN/BUTTONSLEFT", "100", "SCREEN/BUTTONSTOP", "100")
+        fsp.SetFullScreen(False)
+        Cursor.Position = New Point(110, 120)
+
+        For tick As Integer = 1 To 149
+            Raise(ComButton.Timer1, "OnTick")
+        Next
+        Assert.Empty(Commands)
+        ' The 150th tick ends in installing the mouse hook, which is Win32.
+        Assert.ThrowsAny(Of Exception)(Sub() Raise(ComButton.Timer1, "OnTick"))
+
+        Assert.Equal({CF_Actions.CF_ACTION_BEEP}, Commands.ToArray())
+        Assert.Same(ComButton.MoveImage, ComButton.BackgroundImage)
+        Assert.Equal(New Point(10, 20), New Point(DownMouseX, DownMouseY))
+
+        ' The click that ends the press leaves the bar collapsed.
+        Raise(ComButton, "OnClick")
+        Assert.Equal(50, ComButton.Width)
     End Sub
 
     <Fact>
