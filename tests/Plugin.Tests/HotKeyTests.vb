@@ -19,16 +19,16 @@ Public Class HotKeyTests
                                    FrmHotKey.DefInstance.BtnOk.PerformClick()
                                End Sub
         WhileModal(Sub() shown.Add(SetupControl("PAGE").Text & " " & SetupControl("BUTTON1").Text),
-                   Sub() CType(SetupControl("FORWARD"), Button).PerformClick(),
-                   Sub() CType(SetupControl("FORWARD"), Button).PerformClick(),
+                   Sub() Press("FORWARD"),
+                   Sub() Press("FORWARD"),
                    Sub() shown.Add(SetupControl("PAGE").Text & " " & SetupControl("LABEL1").Text),
-                   Sub() CType(SetupControl("BACK"), Button).PerformClick(),
-                   Sub() CType(SetupControl("BACK"), Button).PerformClick(),
+                   Sub() Press("BACK"),
+                   Sub() Press("BACK"),
                    Sub() shown.Add(SetupControl("PAGE").Text),
-                   Sub() CType(SetupControl("BUTTON2"), Button).PerformClick(),
+                   Sub() Press("BUTTON2"),
                    Record,
                    Sub() shown.Add(SetupControl("BUTTON2").Text),
-                   Sub() CType(SetupControl("OK"), Button).PerformClick())
+                   Sub() Press("OK"))
 
         Assert.Equal(DialogResult.OK, fsp.CF_pluginShowSetup())
         Assert.Equal({"PAGE 1/2 ControlKey+A", "PAGE 2/2 Fit Window", "PAGE 1/2", "ControlKey+B"}, shown)
@@ -38,10 +38,10 @@ Public Class HotKeyTests
 
         Dim saved As String = File.ReadAllText(SetingPath)
         DialogAnswer = DialogResult.No
-        WhileModal(Sub() CType(SetupControl("BUTTON1"), Button).PerformClick(),
+        WhileModal(Sub() Press("BUTTON1"),
                    Record,
-                   Sub() CType(SetupControl("OK"), Button).PerformClick(),
-                   Sub() CType(SetupControl("CANCEL"), Button).PerformClick())
+                   Sub() Press("OK"),
+                   Sub() Press("CANCEL"))
 
         Assert.Equal(DialogResult.Cancel, fsp.CF_pluginShowSetup())
         Assert.Equal({"YESNO Save", "YESNO Save"}, Dialogs)

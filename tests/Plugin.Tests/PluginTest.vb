@@ -88,4 +88,8 @@ Public MustInherit Class PluginTest
         Return Application.OpenForms.OfType(Of CFSetup).Single().Controls(name)
     End Function
 
+    Protected Shared Sub Press(ByVal name As String)
+        CType(SetupControl(name), Button).PerformClick()
+    End Sub
+
 End Class
