@@ -166,8 +166,8 @@ Namespace centrafuse.Plugins
         ''' </summary>
         Public Sub CF_setupButtons(ByVal button As SetupButtons, ByVal pressButton As Boolean)
             Dim control As Control = Controls("BUTTON" & CInt(button))
-            control.Tag = If(pressButton, Nothing, CObj(False))
-            control.BackColor = SystemColors.Control
+            SetOn(control, False)
+            If pressButton Then control.Tag = Nothing
         End Sub
 
         Public Sub CF_setButtonOn(ByVal name As String)
