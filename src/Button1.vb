@@ -105,7 +105,7 @@ Public Class Button1
             ' Home stays hidden in windowed mode, so only MinMax and Close are base slots.
             btnwidth = 2 * Full_Screen_Programm.GetInstance.FSP_SET_SCREEN_BUTTON_WIDTH
             If Full_Screen_Programm.GetInstance.FSP_REFRESHAPP_BUTTON_PRESENT = 0 Then btnwidth += Full_Screen_Programm.GetInstance.FSP_SET_SCREEN_BUTTON_WIDTH
-            If Full_Screen_Programm.GetInstance.FSP_KEYBOARD_BUTTON_PRESENT = 0 Then btnwidth += Full_Screen_Programm.GetInstance.FSP_SET_FULLSCREEN_BUTTON_WIDTH
+            If Full_Screen_Programm.GetInstance.FSP_KEYBOARD_BUTTON_PRESENT = 0 Then btnwidth += Full_Screen_Programm.GetInstance.FSP_SET_SCREEN_BUTTON_WIDTH
             Me.Width = btnwidth
             Me.Height = Full_Screen_Programm.GetInstance.FSP_SET_SCREEN_BUTTON_HEIGHT
 
@@ -114,22 +114,22 @@ Public Class Button1
                 Keyboard.Visible = True
                 Keyboard.Left = btnleft
                 Keyboard.Top = 0
-                Keyboard.Height = Full_Screen_Programm.GetInstance.FSP_SET_FULLSCREEN_BUTTON_HEIGHT
-                Keyboard.Width = Full_Screen_Programm.GetInstance.FSP_SET_FULLSCREEN_BUTTON_WIDTH
+                Keyboard.Height = Full_Screen_Programm.GetInstance.FSP_SET_SCREEN_BUTTON_HEIGHT
+                Keyboard.Width = Full_Screen_Programm.GetInstance.FSP_SET_SCREEN_BUTTON_WIDTH
                 Keyboard.Parent = Me
                 Keyboard.BackColor = Color.Transparent
-                btnleft += Full_Screen_Programm.GetInstance.FSP_SET_FULLSCREEN_BUTTON_WIDTH
+                btnleft += Full_Screen_Programm.GetInstance.FSP_SET_SCREEN_BUTTON_WIDTH
             End If
 
             If Full_Screen_Programm.GetInstance.FSP_REFRESHAPP_BUTTON_PRESENT = 0 Then
                 Update.Visible = True
                 Update.Left = btnleft
                 Update.Top = 0
-                Update.Height = Full_Screen_Programm.GetInstance.FSP_SET_FULLSCREEN_BUTTON_HEIGHT
-                Update.Width = Full_Screen_Programm.GetInstance.FSP_SET_FULLSCREEN_BUTTON_WIDTH
+                Update.Height = Full_Screen_Programm.GetInstance.FSP_SET_SCREEN_BUTTON_HEIGHT
+                Update.Width = Full_Screen_Programm.GetInstance.FSP_SET_SCREEN_BUTTON_WIDTH
                 Update.Parent = Me
                 Update.BackColor = Color.Transparent
-                btnleft += Full_Screen_Programm.GetInstance.FSP_SET_FULLSCREEN_BUTTON_WIDTH
+                btnleft += Full_Screen_Programm.GetInstance.FSP_SET_SCREEN_BUTTON_WIDTH
             End If
 
             MinMax.Left = btnleft
@@ -140,7 +140,7 @@ Public Class Button1
             MinMax.Image = MinMax_Max
             MinMax.Parent = Me
             MinMax.BackColor = Color.Transparent
-            btnleft += Full_Screen_Programm.GetInstance.FSP_SET_FULLSCREEN_BUTTON_WIDTH
+            btnleft += Full_Screen_Programm.GetInstance.FSP_SET_SCREEN_BUTTON_WIDTH
 
             Close.Left = btnleft
             Close.Top = 0
@@ -148,7 +148,7 @@ Public Class Button1
             Close.Width = Full_Screen_Programm.GetInstance.FSP_SET_SCREEN_BUTTON_WIDTH
             Close.Parent = Me
             Close.BackColor = Color.Transparent
-            btnleft += Full_Screen_Programm.GetInstance.FSP_SET_FULLSCREEN_BUTTON_WIDTH
+            btnleft += Full_Screen_Programm.GetInstance.FSP_SET_SCREEN_BUTTON_WIDTH
 
             Home.Visible = False
 

@@ -54,29 +54,32 @@ Public Class PluginJobTests
 
     <Fact>
     Public Sub ButtonBarExpandsByModeAndCollapsesOnTheTimer()
-        Dim fsp As Full_Screen_Programm = Init("SCREEN/WIDTH", "800", "SCREEN/BUTTONSLEFT", "740", "SCREEN/BUTTONSTOP", "70", "SCREEN/BUTTONSSHOWTIME", "4",
-                                               "FULLSCREEN/WIDTH", "800", "FULLSCREEN/BUTTONSLEFT", "100", "BUTTON/KEYBOARD", "FALSE")
+        Dim fsp As Full_Screen_Programm = Init("SCREEN/WIDTH", "800", "SCREEN/BUTTONSLEFT", "760", "SCREEN/BUTTONSTOP", "70", "SCREEN/BUTTONSSHOWTIME", "4",
+                                               "SCREEN/BUTTONSWIDTH", "40", "SCREEN/BUTTONSHEIGHT", "40", "BUTTON/REFRESHAPPWINDOW", "FALSE",
+                                               "FULLSCREEN/WIDTH", "800", "FULLSCREEN/BUTTONSLEFT", "200", "FULLSCREEN/BUTTONSWIDTH", "60")
         fsp.SetFullScreen(False)
 
-        ' Windowed: Update, MinMax and Close, centred on 740 and kept inside 800.
+        ' Windowed: Keyboard, MinMax and Close at the windowed size, centred on 760 and kept
+        ' inside 800.
         Raise(ComButton, "OnClick")
-        Assert.Equal(3 * 50, ComButton.Width)
-        Assert.Equal(800 - 150, ComButton.Left)
-        Assert.True(ComButton.Update.Visible)
+        Assert.Equal(3 * 40, ComButton.Width)
+        Assert.Equal(800 - 120, ComButton.Left)
+        Assert.Equal(New Rectangle(80, 0, 40, 40), ComButton.Close.Bounds)
+        Assert.True(ComButton.Keyboard.Visible)
+        Assert.False(ComButton.Update.Visible)
         Assert.False(ComButton.Home.Visible)
         Assert.Equal(4000, ComButton.Timer.Interval)
 
         Raise(ComButton.Timer, "OnTick")
-        Assert.Equal(New Rectangle(740, 70, 50, 50), ComButton.Bounds)
+        Assert.Equal(New Rectangle(760, 70, 40, 40), ComButton.Bounds)
         Assert.False(ComButton.Close.Visible)
 
-        ' Full screen: Update, MinMax, Close and Home, centred on 100.
+        ' Full screen: Keyboard, MinMax, Close and Home, centred on 200.
         fsp.Screen()
         Raise(ComButton, "OnClick")
-        Assert.Equal(4 * 50, ComButton.Width)
-        Assert.Equal(100 - 100, ComButton.Left)
+        Assert.Equal(4 * 60, ComButton.Width)
+        Assert.Equal(200 - 120, ComButton.Left)
         Assert.True(ComButton.Home.Visible)
-        Assert.False(ComButton.Keyboard.Visible)
     End Sub
 
     ''' <summary>
@@ -146,9 +149,7 @@ Public Class PluginJobTests
         Dim fsp As Full_Screen_Programm = Init("SCREEN/WIDTH", "600", "FULLSCREEN/WIDTH", "800")
         fsp.SetFullScreen(False)
 
-        AddHandler Application.ThreadException, Sub(o, e) Console.WriteLine("THREADEX " & e.Exception.GetType.Name)
         Raise(ComButton.Keyboard, "OnClick")
-        Console.WriteLine("after click " & KeyBoardForm.IsDisposed)
         Assert.True(fsp.isKeyboard)
         Assert.Equal(800, fsp.Width)
 
