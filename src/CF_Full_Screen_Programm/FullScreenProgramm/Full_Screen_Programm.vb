@@ -568,21 +568,21 @@ Public Class Full_Screen_Programm
     Private Sub FSP_LAUNCH()
 
         procDE = New Process
-
-        ' LAUNCHER TRUE (0 by the StrComp rule): DEPATH only starts the program that shows the
-        ' window, so it runs apart from procDE, whose exit would shut the plugin down, and procDE
-        ' stays unstarted.
-        If FSP_LAUNCHER = 0 Then
-            Process.Start(New ProcessStartInfo(FSP_SET_DEPATH, FSP_sArguments) With {.WorkingDirectory = FSP_SET_DEPATH.Substring(0, FSP_SET_DEPATH.LastIndexOf("\"))})
-            API.SearchWindow(Nothing, FSP_WINDOWNAME, ThreadPriority.BelowNormal)
-            Return
-        End If
-
         procDE.StartInfo.FileName = FSP_SET_DEPATH
         ' The working directory is everything before the last backslash, so DEPATH must contain
         ' one. Otherwise Substring throws before the process starts.
         procDE.StartInfo.WorkingDirectory = FSP_SET_DEPATH.Substring(0, FSP_SET_DEPATH.LastIndexOf("\"))
         procDE.StartInfo.Arguments = FSP_sArguments
+
+        ' LAUNCHER TRUE (0 by the StrComp rule): DEPATH only starts the program that shows the
+        ' window, so it runs apart from procDE, whose exit would shut the plugin down, and procDE
+        ' stays unstarted.
+        If FSP_LAUNCHER = 0 Then
+            Process.Start(procDE.StartInfo)
+            API.SearchWindow(Nothing, FSP_WINDOWNAME, ThreadPriority.BelowNormal)
+            Return
+        End If
+
         ' Needed for Exited to be raised, which procDE_Disposed handles.
         procDE.EnableRaisingEvents = True
         procDE.Start()
