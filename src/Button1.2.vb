@@ -132,7 +132,7 @@ Public Class Button1
             If FullScreenProgramm.Full_Screen_Programm.GetInstance.FSP_REFRESHAPP_BUTTON_PRESENT = 0 Then LeftD = LeftD + FullScreenProgramm.Full_Screen_Programm.GetInstance.FSP_SET_SCREEN_BUTTON_WIDTH
 
             If FullScreenProgramm.Full_Screen_Programm.GetInstance.FSP_KEYBOARD_BUTTON_PRESENT = 0 Then _
-                LeftD = LeftD + FullScreenProgramm.Full_Screen_Programm.GetInstance.FSP_SET_FULLSCREEN_BUTTON_WIDTH
+                LeftD = LeftD + FullScreenProgramm.Full_Screen_Programm.GetInstance.FSP_SET_SCREEN_BUTTON_WIDTH
 
             Me.Width = LeftD
             Me.Height = FullScreenProgramm.Full_Screen_Programm.GetInstance.FSP_SET_SCREEN_BUTTON_HEIGHT
@@ -142,22 +142,22 @@ Public Class Button1
                 Keyboard.Visible = True
                 Keyboard.Left = i
                 Keyboard.Top = 0
-                Keyboard.Height = FullScreenProgramm.Full_Screen_Programm.GetInstance.FSP_SET_FULLSCREEN_BUTTON_HEIGHT
-                Keyboard.Width = FullScreenProgramm.Full_Screen_Programm.GetInstance.FSP_SET_FULLSCREEN_BUTTON_WIDTH
+                Keyboard.Height = FullScreenProgramm.Full_Screen_Programm.GetInstance.FSP_SET_SCREEN_BUTTON_HEIGHT
+                Keyboard.Width = FullScreenProgramm.Full_Screen_Programm.GetInstance.FSP_SET_SCREEN_BUTTON_WIDTH
                 Keyboard.Parent = Me
                 Keyboard.BackColor = Color.Transparent
-                i = i + FullScreenProgramm.Full_Screen_Programm.GetInstance.FSP_SET_FULLSCREEN_BUTTON_WIDTH
+                i = i + FullScreenProgramm.Full_Screen_Programm.GetInstance.FSP_SET_SCREEN_BUTTON_WIDTH
             End If
 
             If FullScreenProgramm.Full_Screen_Programm.GetInstance.FSP_REFRESHAPP_BUTTON_PRESENT = 0 Then
                 Update.Visible = True
                 Update.Left = i
                 Update.Top = 0
-                Update.Height = FullScreenProgramm.Full_Screen_Programm.GetInstance.FSP_SET_FULLSCREEN_BUTTON_HEIGHT
-                Update.Width = FullScreenProgramm.Full_Screen_Programm.GetInstance.FSP_SET_FULLSCREEN_BUTTON_WIDTH
+                Update.Height = FullScreenProgramm.Full_Screen_Programm.GetInstance.FSP_SET_SCREEN_BUTTON_HEIGHT
+                Update.Width = FullScreenProgramm.Full_Screen_Programm.GetInstance.FSP_SET_SCREEN_BUTTON_WIDTH
                 Update.Parent = Me
                 Update.BackColor = Color.Transparent
-                i = i + FullScreenProgramm.Full_Screen_Programm.GetInstance.FSP_SET_FULLSCREEN_BUTTON_WIDTH
+                i = i + FullScreenProgramm.Full_Screen_Programm.GetInstance.FSP_SET_SCREEN_BUTTON_WIDTH
             End If
 
             MinMax.Left = i
@@ -167,7 +167,7 @@ Public Class Button1
             MinMax.Image = MinMax_Max
             MinMax.Parent = Me
             MinMax.BackColor = Color.Transparent
-            i = i + FullScreenProgramm.Full_Screen_Programm.GetInstance.FSP_SET_FULLSCREEN_BUTTON_WIDTH
+            i = i + FullScreenProgramm.Full_Screen_Programm.GetInstance.FSP_SET_SCREEN_BUTTON_WIDTH
 
             Close.Left = i
             Close.Top = 0
@@ -175,7 +175,7 @@ Public Class Button1
             Close.Width = FullScreenProgramm.Full_Screen_Programm.GetInstance.FSP_SET_SCREEN_BUTTON_WIDTH
             Close.Parent = Me
             Close.BackColor = Color.Transparent
-            i = i + FullScreenProgramm.Full_Screen_Programm.GetInstance.FSP_SET_FULLSCREEN_BUTTON_WIDTH
+            i = i + FullScreenProgramm.Full_Screen_Programm.GetInstance.FSP_SET_SCREEN_BUTTON_WIDTH
 
             ' Home only appears in full screen or keyboard mode.
             Home.Visible = False

@@ -147,7 +147,7 @@ Namespace Global.CF_Full_Screen_Programm.FullScreenProgramm
                     loadSettings()
                 End If
 
-                FSPSetup.Close()
+                FSPSetup.Dispose()
                 FSPSetup = Nothing
             Catch excpt As Exception
                 CFTools.writeError(excpt.ToString())
@@ -173,11 +173,12 @@ Namespace Global.CF_Full_Screen_Programm.FullScreenProgramm
                     API.showW(HWND)
 
                     ' MapVirtualKey with map type 0 gives the scan code for Alt. Alt is pressed,
-                    ' Enter is pressed, then Alt is released with flag &H2 (key up).
+                    ' Enter is pressed and released, then Alt is released with flag &H2 (key up).
                     iConst = MapVirtualKey(&H12, 0)
                     keybd_event(&H12, iConst, 0, 0)
                     Application.DoEvents()
                     keybd_event(&HD, 0, 0, 0)
+                    keybd_event(&HD, 0, &H2, 0)
                     Application.DoEvents()
                     keybd_event(&H12, iConst, &H2, 0)
 
@@ -340,6 +341,7 @@ Namespace Global.CF_Full_Screen_Programm.FullScreenProgramm
 
                 End If
             Catch ex As Exception
+                CFTools.writeError(ex.ToString())
             End Try
         End Sub
 
@@ -529,9 +531,9 @@ Namespace Global.CF_Full_Screen_Programm.FullScreenProgramm
                 Dim proc As New Process()
 
                 proc.StartInfo.FileName = FSP_SET_DEPATH
-                ' The working directory is everything before the last backslash, so FSP_SET_DEPATH
-                ' must contain one. "C:\Apps\nav.exe" gives "C:\Apps".
-                proc.StartInfo.WorkingDirectory = FSP_SET_DEPATH.Substring(0, FSP_SET_DEPATH.LastIndexOf("\"))
+                ' The working directory is FSP_SET_DEPATH's folder, "\" or "/" alike.
+                ' "C:\Apps\nav.exe" gives "C:\Apps", and a bare file name "", the current folder.
+                proc.StartInfo.WorkingDirectory = IO.Path.GetDirectoryName(FSP_SET_DEPATH)
                 proc.StartInfo.Arguments = FSP_sArguments
                 proc.EnableRaisingEvents = True
                 proc.Start()
@@ -543,8 +545,9 @@ Namespace Global.CF_Full_Screen_Programm.FullScreenProgramm
                 End Try
             Else
                 procDE.StartInfo.FileName = FSP_SET_DEPATH
-                procDE.StartInfo.WorkingDirectory = FSP_SET_DEPATH.Substring(0, FSP_SET_DEPATH.LastIndexOf("\"))
+                procDE.StartInfo.WorkingDirectory = IO.Path.GetDirectoryName(FSP_SET_DEPATH)
                 procDE.StartInfo.Arguments = FSP_sArguments
+                procDE.SynchronizingObject = Me
                 procDE.EnableRaisingEvents = True
 
                 procDE.Start()

@@ -115,7 +115,7 @@ Public Class Full_Screen_Programm
                 loadSettings()
             End If
 
-            setup.Close()
+            setup.Dispose()
             setup = Nothing
 
         Catch ex As Exception
@@ -176,7 +176,8 @@ Public Class Full_Screen_Programm
                 VKA = MapVirtualKey(18, 0) 'Convert  Alt to a virtual key code.
                 keybd_event(18, VKA, 0, 0) 'Press the Alt key  down.
                 Application.DoEvents()
-                keybd_event(13, 0, 0, 0) 'Press the Enter key (down and up).
+                keybd_event(13, 0, 0, 0) 'Press the Enter key down.
+                keybd_event(13, 0, 2, 0) 'Release the Enter key.
                 Application.DoEvents()
                 keybd_event(18, VKA, 2, 0) 'Release the Alt key.
 
@@ -373,6 +374,7 @@ Public Class Full_Screen_Programm
             End If
 
         Catch ex As Exception
+            CFTools.writeError(ex.ToString)
         End Try
 
 
@@ -569,9 +571,9 @@ Public Class Full_Screen_Programm
 
         procDE = New Process
         procDE.StartInfo.FileName = FSP_SET_DEPATH
-        ' The working directory is everything before the last backslash, so DEPATH must contain
-        ' one. Otherwise Substring throws before the process starts.
-        procDE.StartInfo.WorkingDirectory = FSP_SET_DEPATH.Substring(0, FSP_SET_DEPATH.LastIndexOf("\"))
+        ' The working directory is DEPATH's folder, "\" or "/" alike; a bare file name gives "", the
+        ' current folder.
+        procDE.StartInfo.WorkingDirectory = IO.Path.GetDirectoryName(FSP_SET_DEPATH)
         procDE.StartInfo.Arguments = FSP_sArguments
 
         ' LAUNCHER TRUE (0 by the StrComp rule): DEPATH only starts the program that shows the
@@ -583,7 +585,8 @@ Public Class Full_Screen_Programm
             Return
         End If
 
-        ' Needed for Exited to be raised, which procDE_Disposed handles.
+        ' Needed for Exited to be raised, which procDE_Disposed handles on the form's own thread.
+        procDE.SynchronizingObject = Me
         procDE.EnableRaisingEvents = True
         procDE.Start()
 

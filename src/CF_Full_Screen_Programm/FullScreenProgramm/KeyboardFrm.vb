@@ -31,7 +31,7 @@ Public Class KeyboardFrm
 
     Private Declare Function GetWindowThreadProcessId Lib "user32" Alias "GetWindowThreadProcessId" (ByVal hwnd As Int32, ByRef lpdwProcessId As Int32) As Int32
 
-    Private Declare Sub keybd_event Lib "user32" Alias "keybd_event" (ByVal bVk As Byte, ByVal bScan As Byte, ByVal dwFlags As Long, ByVal dwExtraInfo As Long)
+    Private Declare Sub keybd_event Lib "user32" Alias "keybd_event" (ByVal bVk As Byte, ByVal bScan As Byte, ByVal dwFlags As Int32, ByVal dwExtraInfo As Int32)
 
 #End Region
     Public KeyDownImage As Image
@@ -329,6 +329,7 @@ Public Class KeyboardFrm
         TextToPicture = Row
 
         Draw.Dispose()
+        Cisty.Dispose()
 
     End Function
     Private Sub MyKeyMouseup(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
