@@ -72,10 +72,10 @@ Public Class KeyboardFrm
     Public Sub clkShift(ByRef cmbl As Integer)
         showW(API.PPC_HWND)
         Threading.Thread.Sleep(100)
-        keybd_event(CByte(&H10), 0, 0, 0)
+        keybd_event(&H10, 0, 0, 0)
         keybd_event(CByte(cmbl), 0, 0, 0)
         keybd_event(CByte(cmbl), 0, KEYEVENTF_KEYUP, 0)
-        keybd_event(CByte(&H10), 0, KEYEVENTF_KEYUP, 0)
+        keybd_event(&H10, 0, KEYEVENTF_KEYUP, 0)
 
     End Sub
     ''' <summary>
@@ -101,7 +101,7 @@ Public Class KeyboardFrm
         ' Must come after the two strings are set, because it copies one of them into
         ' CurentString. It reads the layout of the main window's thread. If that is neither
         ' Russian nor US, it returns 0 and leaves CurentString and KeyLayoutName unset.
-        CurentKeyboardLayout = Me.GetThreadKeyboardLayout((Me.Handle).ToInt32)
+        CurentKeyboardLayout = Me.GetThreadKeyboardLayout(Me.Handle.ToInt32)
 
         If CurentKeyboardLayout = 1 Then CurentString = RusString Else If CurentKeyboardLayout = 2 Then CurentString = EngString
 
@@ -283,7 +283,6 @@ Public Class KeyboardFrm
     ''' </summary>
     Public Sub SetLanguage(ByVal N As Integer)
         Dim LangId As Integer
-        Dim ua As Integer
 
         Select Case N
             Case 1 'Russian Russia
@@ -298,8 +297,8 @@ Public Class KeyboardFrm
 
     Public Sub showW(ByRef lFoundWindow As Integer)
         SetForegroundWindow(lFoundWindow)
-        ShowWindow(lFoundWindow, CInt(9))
-        ShowWindow(lFoundWindow, CInt(10))
+        ShowWindow(lFoundWindow, 9)
+        ShowWindow(lFoundWindow, 10)
     End Sub
     ''' <summary>
     ''' The hidden, AutoSize Txt label is used to measure the text width for horizontal centring.
@@ -409,17 +408,13 @@ Public Class KeyboardFrm
         ' example, the code of Q into Й.
         Select Case Idx
             Case 0 To 9
-                Dim ly As Integer
-                ly = Asc(Mid(EngString, CInt(sender.name) + 1, 1))
-                clk(ly)
+                clk(Asc(Mid(EngString, Idx + 1, 1)))
             Case 10
                 clk(219)
             Case 11
                 clk(221)
             Case 12 To 20
-                Dim lz As Integer
-                lz = Asc(Mid(EngString, CInt(sender.name) + 1, 1))
-                clk(lz)
+                clk(Asc(Mid(EngString, Idx + 1, 1)))
             Case 21
                 clk(186)
             Case 22
@@ -441,9 +436,7 @@ Public Class KeyboardFrm
             Case 26
                 clk(111)
             Case 27 To 33
-                Dim lx As Integer
-                lx = Asc(Mid(EngString, CInt(sender.name) + 1, 1))
-                clk(lx)
+                clk(Asc(Mid(EngString, Idx + 1, 1)))
             Case 34
                 If CurentKeyboardLayout = 1 Then 'Russian
                     clk(188)
@@ -478,9 +471,7 @@ Public Class KeyboardFrm
                     clkShift(191)
                 End If
             Case 39 To 48
-                Dim lxx As Integer
-                lxx = Asc(Mid(EngString, CInt(sender.name) + 1, 1))
-                clk(lxx)
+                clk(Asc(Mid(EngString, Idx + 1, 1)))
             Case 49
                 clk(&H8)
             Case 50
@@ -511,7 +502,7 @@ Public Class KeyboardFrm
 
 
     Public Function GetThreadKeyboardLayout(ByVal hwnd As Int32) As Int32
-        Dim lActiveWindow, lActiveKeyboard, lActiveWinProcessId As Int32, tmp As String
+        Dim lActiveKeyboard, lActiveWinProcessId As Int32
         GetThreadKeyboardLayout = 0
         ' The layout is per thread, so the main window's thread shows what typed keys will produce
         ' there.
@@ -519,11 +510,11 @@ Public Class KeyboardFrm
         Select Case lActiveKeyboard
             ' These match only the handles whose language and layout halves both equal the ids
             ' loaded in SetLanguage. Any other variant falls through and returns 0.
-            Case CInt(&H4190419)
+            Case &H4190419
                 GetThreadKeyboardLayout = 1
                 CurentString = RusString
                 KeyLayoutName = "Eng"
-            Case CInt(&H4090409)
+            Case &H4090409
                 GetThreadKeyboardLayout = 2
                 CurentString = EngString
                 KeyLayoutName = "Rus"
