@@ -379,7 +379,7 @@ Namespace Global.CF_Full_Screen_Programm.FullScreenProgramm
             ' line keep their previous values, and the skin images and the new keyboard form are
             ' not loaded.
             Try
-                Dim buttonwidth, buttonheight, zazor, fontstyle As Integer
+                Dim buttonwidth, buttonheight, gapkeys, fontstyle As Integer
                 Dim fontsize As Single
                 Dim fontname As String
 
@@ -438,7 +438,7 @@ Namespace Global.CF_Full_Screen_Programm.FullScreenProgramm
                 'Keyboard
                 buttonwidth = Integer.Parse(pluginConfig.readPluginField("/APPCONFIG/KEYBOARD/BUTTONSWIDTH"))
                 buttonheight = Integer.Parse(pluginConfig.readPluginField("/APPCONFIG/KEYBOARD/BUTTONSHEIGHT"))
-                zazor = Integer.Parse(pluginConfig.readPluginField("/APPCONFIG/KEYBOARD/GAPKEYS"))
+                gapkeys = Integer.Parse(pluginConfig.readPluginField("/APPCONFIG/KEYBOARD/GAPKEYS"))
                 fontname = pluginConfig.readPluginField("/APPCONFIG/KEYBOARD/FONTNAME").Trim
                 fontsize = Single.Parse(pluginConfig.readPluginField("/APPCONFIG/KEYBOARD/FONTSIZE"))
                 fontstyle = Integer.Parse(pluginConfig.readPluginField("/APPCONFIG/KEYBOARD/FONTSTYLE"))
@@ -507,7 +507,7 @@ Namespace Global.CF_Full_Screen_Programm.FullScreenProgramm
 
                 KeyBoardForm.ButtonWidth = buttonwidth
                 KeyBoardForm.ButtonHeight = buttonheight
-                KeyBoardForm.Zazor = zazor
+                KeyBoardForm.KeyGap = gapkeys
                 KeyBoardForm.Font = New System.Drawing.Font(fontname, fontsize, fontstyle,
                 System.Drawing.GraphicsUnit.Point, CType(204, Byte))
 

@@ -416,7 +416,7 @@ Public Class Full_Screen_Programm
         Dim buttonFontSize As Single
         Dim buttonFontStyle As Integer
         Dim HotkeyString() As String
-        Dim ZapKeys As Integer
+        Dim GapKeys As Integer
 
         ' A single failed parse or missing image skips every later assignment in this block,
         ' including the new KeyBoardForm. The error is logged and the earlier values stay.
@@ -480,7 +480,7 @@ Public Class Full_Screen_Programm
 
             buttonWidth = Integer.Parse(pluginConfig.readPluginField("/APPCONFIG/KEYBOARD/BUTTONSWIDTH"))
             buttonHeight = Integer.Parse(pluginConfig.readPluginField("/APPCONFIG/KEYBOARD/BUTTONSHEIGHT"))
-            ZapKeys = Integer.Parse(pluginConfig.readPluginField("/APPCONFIG/KEYBOARD/GAPKEYS"))
+            GapKeys = Integer.Parse(pluginConfig.readPluginField("/APPCONFIG/KEYBOARD/GAPKEYS"))
             buttonFont = pluginConfig.readPluginField("/APPCONFIG/KEYBOARD/FONTNAME").Trim
             buttonFontSize = Single.Parse(pluginConfig.readPluginField("/APPCONFIG/KEYBOARD/FONTSIZE"))
             buttonFontStyle = Integer.Parse(pluginConfig.readPluginField("/APPCONFIG/KEYBOARD/FONTSTYLE"))
@@ -552,7 +552,7 @@ Public Class Full_Screen_Programm
             KeyBoardForm.KeyFonImage = image.FromFile(SkinPath & "Key_Fon.png")
             KeyBoardForm.ButtonWidth = buttonWidth
             KeyBoardForm.ButtonHeight = buttonHeight
-            KeyBoardForm.Zazor = ZapKeys
+            KeyBoardForm.KeyGap = GapKeys
             KeyBoardForm.Font = New Font(buttonFont, buttonFontSize, buttonFontStyle, GraphicsUnit.Point, 204)
 
         Catch ex As Exception

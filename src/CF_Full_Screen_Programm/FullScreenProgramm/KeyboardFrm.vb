@@ -48,7 +48,7 @@ Public Class KeyboardFrm
     Private VKey(54) As PictureBox
     Public ButtonWidth As Integer
     Public ButtonHeight As Integer
-    Public Zazor As Integer
+    Public KeyGap As Integer
     Private KeyLayoutName As String
     Public Sub New()
         InitializeComponent()
@@ -58,30 +58,30 @@ Public Class KeyboardFrm
     ''' keybd_event types into the foreground window, so the main window is brought forward first
     ''' and given 100 ms to activate. CByte throws for codes outside 0 to 255.
     ''' </summary>
-    Public Sub clk(ByRef cmbl As Integer)
+    Public Sub clk(ByRef KeyCode As Integer)
         showW(API.PPC_HWND)
         Threading.Thread.Sleep(100)
-        keybd_event(CByte(cmbl), 0, 0, 0)
-        keybd_event(CByte(cmbl), 0, KEYEVENTF_KEYUP, 0)
+        keybd_event(CByte(KeyCode), 0, 0, 0)
+        keybd_event(CByte(KeyCode), 0, KEYEVENTF_KEYUP, 0)
     End Sub
 
     ''' <summary>
     ''' Shift (&amp;H10) goes down before the key and comes up after it. Releasing it earlier would
     ''' send the key unshifted.
     ''' </summary>
-    Public Sub clkShift(ByRef cmbl As Integer)
+    Public Sub clkShift(ByRef KeyCode As Integer)
         showW(API.PPC_HWND)
         Threading.Thread.Sleep(100)
         keybd_event(&H10, 0, 0, 0)
-        keybd_event(CByte(cmbl), 0, 0, 0)
-        keybd_event(CByte(cmbl), 0, KEYEVENTF_KEYUP, 0)
+        keybd_event(CByte(KeyCode), 0, 0, 0)
+        keybd_event(CByte(KeyCode), 0, KEYEVENTF_KEYUP, 0)
         keybd_event(&H10, 0, KEYEVENTF_KEYUP, 0)
 
     End Sub
     ''' <summary>
-    ''' Detaches the handlers added in Form1_Load. This assumes Load has filled all 55 slots.
+    ''' Detaches the handlers added in KeyboardFrm_Load. This assumes Load has filled all 55 slots.
     ''' </summary>
-    Private Sub Form1_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
+    Private Sub KeyboardFrm_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
         Dim I As Integer
         For I = 0 To 54
             RemoveHandler VKey(I).MouseDown, AddressOf MyKeyMouseDown
@@ -91,7 +91,7 @@ Public Class KeyboardFrm
 
     End Sub
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub KeyboardFrm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Both strings are 49 characters, one per key 0 to 48. The groups are 12 / 15 / 12 / 10,
         ' which match the row branches below, and Mid(…, I + 1, 1) labels key I.
         RusString = "ЙЦУКЕНГШЩЗХЪФЫВАПРОЛДЖЭ=-+/ЯЧСМИТЬБЮ,.?7894561230"
@@ -108,8 +108,8 @@ Public Class KeyboardFrm
         ' Txt measures label widths in TextToPicture, so it must share the form font before any
         ' key is drawn.
         Txt.Font = Me.Font
-        ' Three rows with four gaps. Example: ButtonHeight 60, Zazor 5 gives 5 + 180 + 15 = 200.
-        Me.Height = Zazor + (3 * ButtonHeight) + (3 * Zazor)
+        ' Three rows with four gaps. Example: ButtonHeight 60, KeyGap 5 gives 5 + 180 + 15 = 200.
+        Me.Height = KeyGap + (3 * ButtonHeight) + (3 * KeyGap)
         Me.BackgroundImage = KeyFonImage
         'Алфавитная клавиатура + цыфры
         For I = 0 To 54
@@ -121,10 +121,10 @@ Public Class KeyboardFrm
             If I >= 0 And I <= 11 Then
                 VKey(I).Width = ButtonWidth
                 VKey(I).Height = ButtonHeight
-                VKey(I).Top = Zazor
-                ' Rows 0 and 2 are offset by half a key. Example: ButtonWidth 40, Zazor 4, I = 3
+                VKey(I).Top = KeyGap
+                ' Rows 0 and 2 are offset by half a key. Example: ButtonWidth 40, KeyGap 4, I = 3
                 ' gives 20 + 120 + 4 + 12 = 156.
-                VKey(I).Left = (CInt(ButtonWidth / 2) + (I * ButtonWidth) + Zazor + (Zazor * I))
+                VKey(I).Left = (CInt(ButtonWidth / 2) + (I * ButtonWidth) + KeyGap + (KeyGap * I))
 
                 VKey(I).Image = TextToPicture(Strings.Mid(CurentString, (I + 1), 1), KeyUpImage, ButtonWidth, ButtonHeight)
 
@@ -132,16 +132,16 @@ Public Class KeyboardFrm
             ElseIf I >= 12 And I <= 26 Then
                 VKey(I).Width = ButtonWidth
                 VKey(I).Height = ButtonHeight
-                VKey(I).Top = Zazor + ButtonHeight + Zazor
-                VKey(I).Left = (((I - 12) * ButtonWidth) + (Zazor * (I - 12))) + Zazor
+                VKey(I).Top = KeyGap + ButtonHeight + KeyGap
+                VKey(I).Left = (((I - 12) * ButtonWidth) + (KeyGap * (I - 12))) + KeyGap
 
                 VKey(I).Image = TextToPicture(Strings.Mid(CurentString, (I + 1), 1), KeyUpImage, ButtonWidth, ButtonHeight)
 
             ElseIf I >= 27 And I <= 38 Then
                 VKey(I).Width = ButtonWidth
                 VKey(I).Height = ButtonHeight
-                VKey(I).Top = Zazor + (2 * ButtonHeight) + (2 * Zazor)
-                VKey(I).Left = CInt(ButtonWidth / 2) + (((I - 27) * ButtonWidth) + (Zazor * (I - 27))) + Zazor
+                VKey(I).Top = KeyGap + (2 * ButtonHeight) + (2 * KeyGap)
+                VKey(I).Left = CInt(ButtonWidth / 2) + (((I - 27) * ButtonWidth) + (KeyGap * (I - 27))) + KeyGap
 
                 VKey(I).Image = TextToPicture(Strings.Mid(CurentString, (I + 1), 1), KeyUpImage, ButtonWidth, ButtonHeight)
                 'Цыфровая клавиатура
@@ -149,87 +149,87 @@ Public Class KeyboardFrm
             ElseIf I >= 39 And I <= 41 Then
                 VKey(I).Width = ButtonWidth
                 VKey(I).Height = ButtonHeight
-                VKey(I).Top = Zazor
+                VKey(I).Top = KeyGap
                 ' The digit block starts after 15 key columns plus two extra gaps, which clears
                 ' the 15-key middle row.
-                VKey(I).Left = (15 * ButtonWidth) + (Zazor * 15) + ((I - 39) * ButtonWidth) + (2 * Zazor) + ((I - 39) * Zazor) + Zazor
+                VKey(I).Left = (15 * ButtonWidth) + (KeyGap * 15) + ((I - 39) * ButtonWidth) + (2 * KeyGap) + ((I - 39) * KeyGap) + KeyGap
 
                 VKey(I).Image = TextToPicture(Strings.Mid(CurentString, (I + 1), 1), KeyUpImage, ButtonWidth, ButtonHeight)
 
             ElseIf I >= 42 And I <= 44 Then
                 VKey(I).Width = ButtonWidth
                 VKey(I).Height = ButtonHeight
-                VKey(I).Top = Zazor + ButtonHeight + Zazor
-                VKey(I).Left = (15 * ButtonWidth) + (Zazor * 15) + ((I - 42) * ButtonWidth) + (2 * Zazor) + ((I - 42) * Zazor) + Zazor
+                VKey(I).Top = KeyGap + ButtonHeight + KeyGap
+                VKey(I).Left = (15 * ButtonWidth) + (KeyGap * 15) + ((I - 42) * ButtonWidth) + (2 * KeyGap) + ((I - 42) * KeyGap) + KeyGap
 
                 VKey(I).Image = TextToPicture(Strings.Mid(CurentString, (I + 1), 1), KeyUpImage, ButtonWidth, ButtonHeight)
 
             ElseIf I >= 45 And I <= 47 Then
                 VKey(I).Width = ButtonWidth
                 VKey(I).Height = ButtonHeight
-                VKey(I).Top = Zazor + (2 * ButtonHeight) + (2 * Zazor)
-                VKey(I).Left = (15 * ButtonWidth) + (Zazor * 15) + ((I - 45) * ButtonWidth) + (2 * Zazor) + ((I - 45) * Zazor) + Zazor
+                VKey(I).Top = KeyGap + (2 * ButtonHeight) + (2 * KeyGap)
+                VKey(I).Left = (15 * ButtonWidth) + (KeyGap * 15) + ((I - 45) * ButtonWidth) + (2 * KeyGap) + ((I - 45) * KeyGap) + KeyGap
 
                 VKey(I).Image = TextToPicture(Strings.Mid(CurentString, (I + 1), 1), KeyUpImage, ButtonWidth, ButtonHeight)
 
             ElseIf I = 48 Then
                 VKey(I).Width = ButtonWidth
                 VKey(I).Height = ButtonHeight
-                VKey(I).Top = Zazor + (2 * ButtonHeight) + (2 * Zazor)
-                VKey(I).Left = (19 * ButtonWidth) + (Zazor * 19) + ((I - 48) * ButtonWidth) + (4 * Zazor) + ((I - 48) * Zazor) + Zazor
+                VKey(I).Top = KeyGap + (2 * ButtonHeight) + (2 * KeyGap)
+                VKey(I).Left = (19 * ButtonWidth) + (KeyGap * 19) + ((I - 48) * ButtonWidth) + (4 * KeyGap) + ((I - 48) * KeyGap) + KeyGap
 
                 VKey(I).Image = TextToPicture(Strings.Mid(CurentString, (I + 1), 1), KeyUpImage, ButtonWidth, ButtonHeight)
             ElseIf I = 49 Then
-                VKey(I).Width = CInt(ButtonWidth * 2.5) + Zazor
+                VKey(I).Width = CInt(ButtonWidth * 2.5) + KeyGap
                 VKey(I).Height = ButtonHeight
-                VKey(I).Top = Zazor
+                VKey(I).Top = KeyGap
                 ' VK_RETURN serves here only as the number 13: the gaps before and between 12
-                ' keys. The key spans 2.5 columns and ends at 15*ButtonWidth + 14*Zazor, just
+                ' keys. The key spans 2.5 columns and ends at 15*ButtonWidth + 14*KeyGap, just
                 ' before the digit block.
-                VKey(I).Left = ((ButtonWidth / 2) + ((12 * ButtonWidth) + (Zazor * VK_RETURN)))
+                VKey(I).Left = ((ButtonWidth / 2) + ((12 * ButtonWidth) + (KeyGap * VK_RETURN)))
 
-                VKey(I).Image = TextToPicture("<<", KeyUpImage, CInt(ButtonWidth * 2.5) + Zazor, ButtonHeight)
+                VKey(I).Image = TextToPicture("<<", KeyUpImage, CInt(ButtonWidth * 2.5) + KeyGap, ButtonHeight)
             ElseIf I = 50 Then
-                VKey(I).Width = CInt(ButtonWidth * 2.5) + Zazor
+                VKey(I).Width = CInt(ButtonWidth * 2.5) + KeyGap
                 VKey(I).Height = ButtonHeight
-                VKey(I).Top = Zazor + (2 * ButtonHeight) + (2 * Zazor)
-                VKey(I).Left = ((ButtonWidth / 2) + ((12 * ButtonWidth) + (Zazor * VK_RETURN)))
+                VKey(I).Top = KeyGap + (2 * ButtonHeight) + (2 * KeyGap)
+                VKey(I).Left = ((ButtonWidth / 2) + ((12 * ButtonWidth) + (KeyGap * VK_RETURN)))
 
-                VKey(I).Image = TextToPicture("", KeyUpImage, CInt(ButtonWidth * 2.5) + Zazor, ButtonHeight)
+                VKey(I).Image = TextToPicture("", KeyUpImage, CInt(ButtonWidth * 2.5) + KeyGap, ButtonHeight)
 
             ElseIf I = 51 Then
                 VKey(I).Width = ButtonWidth
                 VKey(I).Height = ButtonHeight
-                VKey(I).Top = Zazor + (2 * ButtonHeight) + (2 * Zazor)
+                VKey(I).Top = KeyGap + (2 * ButtonHeight) + (2 * KeyGap)
                 ' VK_MENU serves here only as the number 18, a column count. Keys 51, 48 and 52
                 ' fill the three columns under keys 53 and 54.
-                VKey(I).Left = (VK_MENU * ButtonWidth) + (Zazor * VK_MENU) + 4 * Zazor + Zazor
+                VKey(I).Left = (VK_MENU * ButtonWidth) + (KeyGap * VK_MENU) + 4 * KeyGap + KeyGap
 
                 VKey(I).Image = TextToPicture("<", KeyUpImage, ButtonWidth, ButtonHeight)
 
             ElseIf I = 52 Then
                 VKey(I).Width = ButtonWidth
                 VKey(I).Height = ButtonHeight
-                VKey(I).Top = Zazor + (2 * ButtonHeight) + (2 * Zazor)
-                VKey(I).Left = (20 * ButtonWidth) + (Zazor * 20) + 4 * Zazor + Zazor
+                VKey(I).Top = KeyGap + (2 * ButtonHeight) + (2 * KeyGap)
+                VKey(I).Left = (20 * ButtonWidth) + (KeyGap * 20) + 4 * KeyGap + KeyGap
 
                 VKey(I).Image = TextToPicture(">", KeyUpImage, ButtonWidth, ButtonHeight)
 
             ElseIf I = 53 Then
-                VKey(I).Width = (ButtonWidth * 3) + (Zazor * 2)
+                VKey(I).Width = (ButtonWidth * 3) + (KeyGap * 2)
                 VKey(I).Height = ButtonHeight
-                VKey(I).Top = Zazor + ButtonHeight + Zazor
-                VKey(I).Left = (VK_MENU * ButtonWidth) + (Zazor * VK_MENU) + 4 * Zazor + Zazor
+                VKey(I).Top = KeyGap + ButtonHeight + KeyGap
+                VKey(I).Left = (VK_MENU * ButtonWidth) + (KeyGap * VK_MENU) + 4 * KeyGap + KeyGap
                 ' The label names the layout this key switches to, so it reads "Eng" while Russian
                 ' is active.
-                VKey(I).Image = TextToPicture(KeyLayoutName, KeyUpImage, (ButtonWidth * 3) + (Zazor * 2), ButtonHeight)
+                VKey(I).Image = TextToPicture(KeyLayoutName, KeyUpImage, (ButtonWidth * 3) + (KeyGap * 2), ButtonHeight)
 
             ElseIf I = 54 Then
-                VKey(I).Width = (ButtonWidth * 3) + (Zazor * 2)
+                VKey(I).Width = (ButtonWidth * 3) + (KeyGap * 2)
                 VKey(I).Height = ButtonHeight
-                VKey(I).Top = Zazor
-                VKey(I).Left = (VK_MENU * ButtonWidth) + (Zazor * VK_MENU) + 4 * Zazor + Zazor
-                VKey(I).Image = TextToPicture("Hide", KeyUpImage, (ButtonWidth * 3) + (Zazor * 2), ButtonHeight)
+                VKey(I).Top = KeyGap
+                VKey(I).Left = (VK_MENU * ButtonWidth) + (KeyGap * VK_MENU) + 4 * KeyGap + KeyGap
+                VKey(I).Image = TextToPicture("Hide", KeyUpImage, (ButtonWidth * 3) + (KeyGap * 2), ButtonHeight)
             End If
             VKey(I).SizeMode = PictureBoxSizeMode.StretchImage
 
@@ -255,9 +255,9 @@ Public Class KeyboardFrm
 
                 VKey(I).Image = TextToPicture(Strings.Mid(CurentString, (I + 1), 1), KeyUpImage, ButtonWidth, ButtonHeight)
             ElseIf I = 49 Then
-                VKey(I).Image = TextToPicture("<<", KeyUpImage, CInt(ButtonWidth * 2.5) + Zazor, ButtonHeight)
+                VKey(I).Image = TextToPicture("<<", KeyUpImage, CInt(ButtonWidth * 2.5) + KeyGap, ButtonHeight)
             ElseIf I = 50 Then
-                VKey(I).Image = TextToPicture("", KeyUpImage, CInt(ButtonWidth * 2.5) + Zazor, ButtonHeight)
+                VKey(I).Image = TextToPicture("", KeyUpImage, CInt(ButtonWidth * 2.5) + KeyGap, ButtonHeight)
 
             ElseIf I = 51 Then
 
@@ -270,7 +270,7 @@ Public Class KeyboardFrm
             ElseIf I = 53 Then
 
             ElseIf I = 54 Then
-                VKey(I).Image = TextToPicture("Hide", KeyUpImage, (ButtonWidth * 3) + (Zazor * 2), ButtonHeight)
+                VKey(I).Image = TextToPicture("Hide", KeyUpImage, (ButtonWidth * 3) + (KeyGap * 2), ButtonHeight)
             End If
 
 
@@ -307,28 +307,28 @@ Public Class KeyboardFrm
     Private Function TextToPicture(ByVal ButtonText As String, ByVal Image_ As Image, ByVal ImageWidth As Integer, ByVal ImageHeight As Integer) As Image
 
         Dim X, Y As Integer
-        Dim Row As Bitmap
+        Dim Picture As Bitmap
         Dim Draw As Graphics
-        Dim Cisty As SolidBrush
+        Dim TextBrush As SolidBrush
 
         Txt.Text = ButtonText
 
         X = (ImageWidth / 2) - (Txt.Width / 2)
         Y = (ImageHeight / 2) - (Font.Height / 2)
 
-        Cisty = New SolidBrush(ForeColor)
+        TextBrush = New SolidBrush(ForeColor)
 
-        Row = New Bitmap(ImageWidth, ImageHeight)
+        Picture = New Bitmap(ImageWidth, ImageHeight)
 
-        Draw = Graphics.FromImage(Row)
+        Draw = Graphics.FromImage(Picture)
 
         Draw.DrawImage(Image_, 0, 0, ImageWidth, ImageHeight)
-        Draw.DrawString(ButtonText, Font, Cisty, X, Y)
+        Draw.DrawString(ButtonText, Font, TextBrush, X, Y)
 
-        TextToPicture = Row
+        TextToPicture = Picture
 
         Draw.Dispose()
-        Cisty.Dispose()
+        TextBrush.Dispose()
 
     End Function
     Private Sub MyKeyMouseup(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
@@ -344,9 +344,9 @@ Public Class KeyboardFrm
             sender.Image = TextToPicture(Strings.Mid(CurentString, (Idx + 1), 1), KeyUpImage, ButtonWidth, ButtonHeight)
 
         ElseIf Idx = 49 Then
-            sender.Image = TextToPicture("<<", KeyUpImage, CInt(ButtonWidth * 2.5) + Zazor, ButtonHeight)
+            sender.Image = TextToPicture("<<", KeyUpImage, CInt(ButtonWidth * 2.5) + KeyGap, ButtonHeight)
         ElseIf Idx = 50 Then
-            sender.Image = TextToPicture("", KeyUpImage, CInt(ButtonWidth * 2.5) + Zazor, ButtonHeight)
+            sender.Image = TextToPicture("", KeyUpImage, CInt(ButtonWidth * 2.5) + KeyGap, ButtonHeight)
 
         ElseIf Idx = 51 Then
 
@@ -357,10 +357,10 @@ Public Class KeyboardFrm
             sender.Image = TextToPicture(">", KeyUpImage, ButtonWidth, ButtonHeight)
 
         ElseIf Idx = 53 Then
-            sender.Image = TextToPicture(KeyLayoutName, KeyUpImage, (ButtonWidth * 3) + (Zazor * 2), ButtonHeight)
+            sender.Image = TextToPicture(KeyLayoutName, KeyUpImage, (ButtonWidth * 3) + (KeyGap * 2), ButtonHeight)
 
         ElseIf Idx = 54 Then
-            sender.Image = TextToPicture("Hide", KeyUpImage, (ButtonWidth * 3) + (Zazor * 2), ButtonHeight)
+            sender.Image = TextToPicture("Hide", KeyUpImage, (ButtonWidth * 3) + (KeyGap * 2), ButtonHeight)
         End If
 
 
@@ -383,9 +383,9 @@ Public Class KeyboardFrm
 
         ElseIf Idx = 49 Then
 
-            sender.Image = TextToPicture("<<", KeyDownImage, CInt(ButtonWidth * 2.5) + Zazor, ButtonHeight)
+            sender.Image = TextToPicture("<<", KeyDownImage, CInt(ButtonWidth * 2.5) + KeyGap, ButtonHeight)
         ElseIf Idx = 50 Then
-            sender.Image = TextToPicture("", KeyDownImage, CInt(ButtonWidth * 2.5) + Zazor, ButtonHeight)
+            sender.Image = TextToPicture("", KeyDownImage, CInt(ButtonWidth * 2.5) + KeyGap, ButtonHeight)
         ElseIf Idx = 51 Then
 
             sender.Image = TextToPicture("<", KeyDownImage, ButtonWidth, ButtonHeight)
@@ -395,11 +395,11 @@ Public Class KeyboardFrm
             sender.Image = TextToPicture(">", KeyDownImage, ButtonWidth, ButtonHeight)
 
         ElseIf Idx = 53 Then
-            sender.Image = TextToPicture(KeyLayoutName, KeyDownImage, (ButtonWidth * 3) + (Zazor * 2), ButtonHeight)
+            sender.Image = TextToPicture(KeyLayoutName, KeyDownImage, (ButtonWidth * 3) + (KeyGap * 2), ButtonHeight)
 
         ElseIf Idx = 54 Then
 
-            sender.Image = TextToPicture("Hide", KeyDownImage, (ButtonWidth * 3) + (Zazor * 2), ButtonHeight)
+            sender.Image = TextToPicture("Hide", KeyDownImage, (ButtonWidth * 3) + (KeyGap * 2), ButtonHeight)
         End If
 
 
