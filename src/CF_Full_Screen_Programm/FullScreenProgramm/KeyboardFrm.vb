@@ -183,17 +183,16 @@ Public Class KeyboardFrm
                 VKey(I).Width = CInt(ButtonWidth * 2.5) + KeyGap
                 VKey(I).Height = ButtonHeight
                 VKey(I).Top = KeyGap
-                ' VK_RETURN serves here only as the number 13: the gaps before and between 12
-                ' keys. The key spans 2.5 columns and ends at 15*ButtonWidth + 14*KeyGap, just
-                ' before the digit block.
-                VKey(I).Left = ((ButtonWidth / 2) + ((12 * ButtonWidth) + (KeyGap * VK_RETURN)))
+                ' 13 gaps: before and between 12 keys. The key spans 2.5 columns and ends at
+                ' 15*ButtonWidth + 14*KeyGap, just before the digit block.
+                VKey(I).Left = ((ButtonWidth / 2) + ((12 * ButtonWidth) + (KeyGap * 13)))
 
                 VKey(I).Image = TextToPicture("<<", KeyUpImage, CInt(ButtonWidth * 2.5) + KeyGap, ButtonHeight)
             ElseIf I = 50 Then
                 VKey(I).Width = CInt(ButtonWidth * 2.5) + KeyGap
                 VKey(I).Height = ButtonHeight
                 VKey(I).Top = KeyGap + (2 * ButtonHeight) + (2 * KeyGap)
-                VKey(I).Left = ((ButtonWidth / 2) + ((12 * ButtonWidth) + (KeyGap * VK_RETURN)))
+                VKey(I).Left = ((ButtonWidth / 2) + ((12 * ButtonWidth) + (KeyGap * 13)))
 
                 VKey(I).Image = TextToPicture("", KeyUpImage, CInt(ButtonWidth * 2.5) + KeyGap, ButtonHeight)
 
@@ -201,9 +200,8 @@ Public Class KeyboardFrm
                 VKey(I).Width = ButtonWidth
                 VKey(I).Height = ButtonHeight
                 VKey(I).Top = KeyGap + (2 * ButtonHeight) + (2 * KeyGap)
-                ' VK_MENU serves here only as the number 18, a column count. Keys 51, 48 and 52
-                ' fill the three columns under keys 53 and 54.
-                VKey(I).Left = (VK_MENU * ButtonWidth) + (KeyGap * VK_MENU) + 4 * KeyGap + KeyGap
+                ' Keys 51, 48 and 52 fill the three columns from column 18, under keys 53 and 54.
+                VKey(I).Left = (18 * ButtonWidth) + (KeyGap * 18) + 4 * KeyGap + KeyGap
 
                 VKey(I).Image = TextToPicture("<", KeyUpImage, ButtonWidth, ButtonHeight)
 
@@ -219,7 +217,7 @@ Public Class KeyboardFrm
                 VKey(I).Width = (ButtonWidth * 3) + (KeyGap * 2)
                 VKey(I).Height = ButtonHeight
                 VKey(I).Top = KeyGap + ButtonHeight + KeyGap
-                VKey(I).Left = (VK_MENU * ButtonWidth) + (KeyGap * VK_MENU) + 4 * KeyGap + KeyGap
+                VKey(I).Left = (18 * ButtonWidth) + (KeyGap * 18) + 4 * KeyGap + KeyGap
                 ' The label names the layout this key switches to, so it reads "Eng" while Russian
                 ' is active.
                 VKey(I).Image = TextToPicture(KeyLayoutName, KeyUpImage, (ButtonWidth * 3) + (KeyGap * 2), ButtonHeight)
@@ -228,7 +226,7 @@ Public Class KeyboardFrm
                 VKey(I).Width = (ButtonWidth * 3) + (KeyGap * 2)
                 VKey(I).Height = ButtonHeight
                 VKey(I).Top = KeyGap
-                VKey(I).Left = (VK_MENU * ButtonWidth) + (KeyGap * VK_MENU) + 4 * KeyGap + KeyGap
+                VKey(I).Left = (18 * ButtonWidth) + (KeyGap * 18) + 4 * KeyGap + KeyGap
                 VKey(I).Image = TextToPicture("Hide", KeyUpImage, (ButtonWidth * 3) + (KeyGap * 2), ButtonHeight)
             End If
             VKey(I).SizeMode = PictureBoxSizeMode.StretchImage
