@@ -345,8 +345,7 @@ Public Class Full_Screen_Programm
      isVisible = False
         isPanelSet = False
 
-     ' Must be set before anything calls GetInstance; FSP_LAUNCH reads the sleep time through it.
-     ' GetInstance returns Nothing until this runs.
+     ' Must be set before anything calls GetInstance, which returns Nothing until this runs.
      _instance = Me
 
         ' If either hook install throws, the rest of init still runs.
@@ -592,7 +591,7 @@ Public Class Full_Screen_Programm
 
         ' Waits the configured delay before the caption search. Embedding continues in
         ' API_WindowFound when API raises WindowFound.
-        Thread.Sleep(Full_Screen_Programm.GetInstance.FSP_THREAD_SLEEP)
+        Thread.Sleep(FSP_THREAD_SLEEP)
 
         API.SearchWindow(Nothing, FSP_WINDOWNAME, ThreadPriority.BelowNormal)
 
