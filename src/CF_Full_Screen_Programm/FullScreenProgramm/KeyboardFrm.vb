@@ -8,8 +8,6 @@ Public Class KeyboardFrm
 
 #Region "API"
     Const KLF_ACTIVATE As Short = 1 'Activate the layout
-    Const VK_RETURN = &HD 'Встроенная константа API для кода кнопки Enter
-    Const VK_MENU As Integer = &H12 'Встроенная константа API для кода кнопки alt
     Const KEYEVENTF_KEYUP As Integer = &H2
     Const WM_INPUTLANGCHANGEREQUEST As Integer = &H50
 
